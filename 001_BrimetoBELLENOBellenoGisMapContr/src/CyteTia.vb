@@ -237,7 +237,7 @@ Public Class CyteTia
     Public Function getLayerName(ByVal index As Integer) As String Implements ItpsMapControl.getLayerName
         Return ESRIMAP.Layer(index).Name
     End Function
-    Private Property ItpsMapControl_item(ByVal index As Integer) As Boolean Implements ItpsMapControl.item
+    Private Property ItpsMapControl_item(ByVal index As Integer) As Boolean Implements ItpsMapControl.LayerVisibility
         Get
             Return ESRIMAP.Layer(index).Visible
         End Get

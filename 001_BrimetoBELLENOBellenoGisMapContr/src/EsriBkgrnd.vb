@@ -1,7 +1,7 @@
 Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.esriSystem
 Imports System.Runtime.InteropServices
-Imports Brimeto.BELLENO.BellenoGisMapControls.ItpsMapControl
+Imports Extents = Brimeto.BELLENO.BellenoGisMapControls.ItpsMapControl.Extents
 Imports ESRI.ArcGIS.Geometry
 Imports ESRI.ArcGIS.Geodatabase
 Imports VDProLib5
@@ -18,7 +18,6 @@ Public Class EsriBkgrnd
     Private sVdfFile As String
     Private sGrpFile As String
     Private VD As AxVDProLib5.AxVDPro
-    Private gbEntireDataset As Boolean
     Private gbExportAllFields As Boolean
     Private dGridSize As Double
     Private iMaxEntities As Integer
@@ -329,7 +328,7 @@ Public Class EsriBkgrnd
                             End If
                             i = i + 1
                         Loop
-                        If gbEntireDataset Or (testPointInsideRectangle(FirstPt, tile.LowerLeft.X, tile.LowerLeft.Y, tile.Height, tile.Width)) Then
+                        If Not gbTestPolylineMiddlePoint Or (testPointInsideRectangle(FirstPt, tile.LowerLeft.X, tile.LowerLeft.Y, tile.Height, tile.Width)) Then
                             If allowMPoly Then
                                 line = VD.ActiveDocument.Entities.AddPolyLine(Coordlist)
                                 line.Flag = vdConstPlineFlag.VD_PLINE_CLOSED
@@ -378,7 +377,7 @@ Public Class EsriBkgrnd
                             ' drawn. A polygon reaching into neighbouring windows is then
                             ' drawn by just one of them, unless that point lies exactly on a
                             ' shared edge, which the inclusive test accepts on both sides.
-                            If gbEntireDataset Or (testPointInsideRectangle(FirstPt, tile.LowerLeft.X, tile.LowerLeft.Y, tile.Height, tile.Width)) Then
+                            If Not gbTestPolylineMiddlePoint Or (testPointInsideRectangle(FirstPt, tile.LowerLeft.X, tile.LowerLeft.Y, tile.Height, tile.Width)) Then
                                 If allowMPoly Then
                                     line = VD.ActiveDocument.Entities.AddPolyLine(Coordlist)
                                     line.Flag = vdConstPlineFlag.VD_PLINE_CLOSED
@@ -482,7 +481,7 @@ Public Class EsriBkgrnd
                                     End If
                                 End If
 
-                            ElseIf gbEntireDataset Or (testPointInsideRectangle(curr.Point(curr.PointCount \ 2), tile.LowerLeft.X, tile.LowerLeft.Y, tile.Height, tile.Width)) Then
+                            ElseIf Not gbTestPolylineMiddlePoint Or (testPointInsideRectangle(curr.Point(curr.PointCount \ 2), tile.LowerLeft.X, tile.LowerLeft.Y, tile.Height, tile.Width)) Then
                                 If allowMPoly Then
                                     line = VD.ActiveDocument.Entities.AddPolyLine(Coordlist)
                                     AddXProperties(line, row, xproplist)

@@ -325,6 +325,8 @@ Public Class frmMain
                 ' The debug log is recreated on every start, so it holds only the latest run.
                 If File.Exists(sLog) Then File.Delete(sLog)
                 Trace.Listeners.Add(New TextWriterTraceListener(sLog))
+                ' An unattended run ends without FormClosing's flush, so every line is written at once.
+                Trace.AutoFlush = True
             End If
             Trace.WriteLine("Program Started")
             Trace.WriteLine("Command: " & Command())
@@ -528,16 +530,17 @@ Public Class frmMain
                     sLayer = sLyr & "-OFF"
                 End If
                 Dim i As Integer = 0
-                ' The checklist and the name-to-file map are rebuilt from every layer in the
-                ' control, not just the one that was added.
+                ' The checklist is rebuilt from every layer in the control. Each layer keeps the
+                ' entry of the file it came from; a layer new to the map takes the file just
+                ' added, and its -ON or -OFF state.
                 clbLyrFiles.Items.Clear()
-                Me.sLayerFileList.Clear()
                 Do While i < bellenoGisMapControl.layerCount
-                    bVisible = bellenoGisMapControl.LayerVisibility(i)
+                    If Not Me.sLayerFileList.ContainsKey(bellenoGisMapControl.getLayerName(i)) Then
+                        Me.sLayerFileList(bellenoGisMapControl.getLayerName(i)) = sLayer
+                        bellenoGisMapControl.LayerVisibility(i) = bVisible
+                    End If
 
-                    Me.sLayerFileList(bellenoGisMapControl.getLayerName(i)) = sLayer
-
-                    Me.clbLyrFiles.Items.Add(bellenoGisMapControl.getLayerName(i), bVisible)
+                    Me.clbLyrFiles.Items.Add(bellenoGisMapControl.getLayerName(i), bellenoGisMapControl.LayerVisibility(i))
                     i += 1
                 Loop
             End If
@@ -596,6 +599,9 @@ Public Class frmMain
 
             End If
         Next
+        ' Checking a layer while the list is rebuilt saves the entries made so far, so the whole
+        ' list is saved once all are loaded.
+        SaveLayerList()
 
     End Sub
 
