@@ -34,14 +34,14 @@ Public Module Helpers
         File.WriteAllLines(IniPath, lines)
     End Sub
 
-    ''' <summary>Runs the action, closing each message box it shows; gives their texts.</summary>
+    ''' <summary>Runs the action, closing each dialog it shows; gives their type names and texts.</summary>
     Public Function MessagesShownBy(ByVal action As Action) As List(Of String)
         Dim texts As New List(Of String)
         Dim tmr As New Timer With {.Interval = 200}
         AddHandler tmr.Tick, Sub()
                                  For Each frm As Form In Application.OpenForms.Cast(Of Form).ToList
-                                     If frm.GetType.Name.Contains("MessageBox") Then
-                                         texts.Add(String.Join("|", frm.GetType.GetFields(BindingFlags.NonPublic Or BindingFlags.Instance).
+                                     If frm.Modal Then
+                                         texts.Add(frm.GetType.Name & "|" & String.Join("|", frm.GetType.GetFields(BindingFlags.NonPublic Or BindingFlags.Instance).
                                              Where(Function(f) f.FieldType Is GetType(String)).Select(Function(f) f.GetValue(frm))))
                                          frm.Close()
                                      End If
@@ -58,8 +58,12 @@ Public Module Helpers
 
     ''' <summary>Sends a mouse event (Down, Move or Up) to a control as WinForms does.</summary>
     Public Sub Mouse(ByVal ctl As Control, ByVal sEvent As String, ByVal button As MouseButtons, ByVal x As Integer, ByVal y As Integer)
-        GetType(Control).GetMethod("OnMouse" & sEvent, BindingFlags.NonPublic Or BindingFlags.Instance).
-            Invoke(ctl, {New MouseEventArgs(button, 1, x, y, 0)})
+        Raise(ctl, "OnMouse" & sEvent, New MouseEventArgs(button, 1, x, y, 0))
+    End Sub
+
+    ''' <summary>Calls a control's protected On... method, as WinForms does for input.</summary>
+    Public Sub Raise(ByVal ctl As Control, ByVal sMethod As String, ByVal e As EventArgs)
+        GetType(Control).GetMethod(sMethod, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, {e.GetType}, Nothing).Invoke(ctl, {e})
     End Sub
 
     Public Sub PumpFor(ByVal iMilliseconds As Integer)
