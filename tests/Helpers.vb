@@ -7,7 +7,8 @@ Public Module Helpers
     Public ReadOnly IniPath As String = Path.ChangeExtension(GetType(frmMain).Assembly.Location, ".ini")
 
     ''' <summary>A new folder holding the layer files roads.json (two lines, one far out), sites.json
-    ''' (two points), town.lyr (a group of both) and doc.mxd (sites alone).</summary>
+    ''' (two points), areas.json (a polygon with a hole, one without), town.lyr (a group of roads and
+    ''' sites) and doc.mxd (sites alone).</summary>
     Public Function NewData() As String
         Dim sFolder As String = Path.Combine(Path.GetTempPath, "fmtest" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(sFolder)
@@ -17,6 +18,9 @@ Public Module Helpers
         WriteCollection(sFolder, "sites",
             Feature("Point", "[50,60]", """NAME"":""O'Brien House"",""TOID"":""p1"""),
             Feature("Point", "[700,800]", """NAME"":""Church"""))
+        WriteCollection(sFolder, "areas",
+            Feature("Polygon", "[[[0,0],[10,0],[10,10],[0,10],[0,0]],[[2,2],[4,2],[4,4],[2,4],[2,2]]]", """DESCTERM"":""Building"",""TOID"":""a1"",""THEME"":""Buildings"",""HEIGHT"":7"),
+            Feature("Polygon", "[[[20,0],[30,0],[30,10],[20,0]]]", """TOID"":""a2"""))
         File.WriteAllLines(Path.Combine(sFolder, "town.lyr"), {"roads.json", "sites.json"})
         File.WriteAllLines(Path.Combine(sFolder, "doc.mxd"), {"sites.json"})
         Return sFolder
@@ -29,6 +33,15 @@ Public Module Helpers
     Public Sub WriteCollection(ByVal sFolder As String, ByVal sName As String, ByVal ParamArray features() As String)
         File.WriteAllText(Path.Combine(sFolder, sName & ".json"), "{""type"":""FeatureCollection"",""features"":[" & String.Join(",", features) & "]}")
     End Sub
+
+    ''' <summary>What an export of the window writes, one line an entity.</summary>
+    Public Function Export(ByVal bkg As Brimeto.BELLENO.BellenoGisMapControls.IMapBkgrnd, ByVal xMin As Double, ByVal yMin As Double, ByVal xMax As Double, ByVal yMax As Double) As String()
+        Dim VD As New AxVDProLib5.AxVDPro
+        bkg.createBackgroundVdf(VD, New Brimeto.BELLENO.BellenoGisMapControls.ItpsMapControl.Extents(xMin, yMin, xMax, yMax))
+        Dim sFile As String = Path.GetTempFileName
+        VD.ActiveDocument.SaveAs(sFile, CType(100, VDProLib5.VdConstFileVer))
+        Return File.ReadAllLines(sFile)
+    End Function
 
     Public Sub WriteIni(ByVal ParamArray lines() As String)
         File.WriteAllLines(IniPath, lines)
