@@ -56,7 +56,6 @@ Public Class ProgramTests
         Try
             Using frm As New frmMain
             End Using
-            Trace.Flush()
             Assert.StartsWith("Program Started", File.ReadAllText(sLog))
         Finally
             Trace.Listeners.OfType(Of TextWriterTraceListener).ToList.ForEach(Sub(l)

@@ -9,7 +9,7 @@ Public Class BellenoCadcorpMapControl
     Inherits UserControl
     Implements ItpsMapControl
 
-    Private WithEvents SISMAP As New BellenoSisMapControl
+    Private SISMAP As New BellenoSisMapControl
 
     Public Sub New()
         SISMAP.Dock = DockStyle.Fill

@@ -104,8 +104,9 @@ Public Class EsriBkgrnd
             ' The window coordinates are read in the map's spatial reference. The filter then
             ' returns features stored in other references that overlap the same area.
             spfil.Geometry.SpatialReference = ESRIMap.SpatialReference
-            ' Intersects also returns features only partly inside the window. CreateVD decides
-            ' per feature, from one chosen point, whether it is actually drawn.
+            ' Intersects also returns features only partly inside the window. With
+            ' TestPolylineMiddlePoint, CreateVD decides per feature, from one chosen point,
+            ' whether it is actually drawn; without it, every feature returned is drawn.
             spfil.SpatialRel = ESRI.ArcGIS.Geodatabase.esriSpatialRelEnum.esriSpatialRelIntersects
             RaiseEvent statusUpdate("Export Count " & gsStatusMessage)
             Trace.WriteLine("Exporting " & gsStatusMessage)
