@@ -129,14 +129,14 @@ Namespace ESRI.ArcGIS.Geodatabase
         End Function
 
         Public Function Search(ByVal filter As QueryFilter, ByVal recycling As Boolean) As ICursor Implements ITable.Search
-            Return New Cursor(Rows(filter))
+            Return New Cursor(Matching(filter).Select(Function(f) CType(New Feature(f, mFields), IRow)))
         End Function
 
         Public Function RowCount(ByVal filter As QueryFilter) As Integer Implements ITable.RowCount
-            Return Rows(filter).Count
+            Return Matching(filter).Count
         End Function
 
-        Private Function Rows(ByVal filter As QueryFilter) As List(Of IRow)
+        Private Function Matching(ByVal filter As QueryFilter) As List(Of DataFeature)
             Dim found As IEnumerable(Of DataFeature) = mData.Features
             Dim spatial = TryCast(filter, SpatialFilter)
             If spatial IsNot Nothing AndAlso spatial.Geometry IsNot Nothing Then
@@ -151,7 +151,7 @@ Namespace ESRI.ArcGIS.Geodatabase
                 Dim pattern As New Regex("^" & Regex.Escape(m.Groups("pattern").Value.Replace("''", "'")).Replace("%", ".*").Replace("_", ".") & "$", RegexOptions.Singleline)
                 found = found.Where(Function(f) f.Values(iField) IsNot Nothing AndAlso pattern.IsMatch(f.Values(iField).ToString.ToUpper))
             End If
-            Return found.Select(Function(f) CType(New Feature(f, mFields), IRow)).ToList
+            Return found.ToList
         End Function
     End Class
 End Namespace
