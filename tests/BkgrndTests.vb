@@ -30,6 +30,21 @@ Public Class BkgrndTests
     End Sub
 
     <Fact>
+    Public Sub GroupsInAGroupAndNullToidsArePassedOverAndABadValueFailsTheExport()
+        Dim sData As String = NewData()
+        WriteCollection(sData, "plots", Feature("LineString", "[[0,0],[5,5]]", """TOID"":""t1"""), Feature("LineString", "[[1,1],[6,6]]", """NAME"":""lot"""))
+        WriteCollection(sData, "labels", Feature("LineString", "[[0,0],[10,4]]", """TEXT"":""Mill"",""TEXTHEIGHT"":""tall"""))
+        Dim map As New CyteTia
+        For Each sFile As String In {"region.lyr", "plots.json", "labels.json"}
+            map.addLayerFromFile(Path.Combine(sData, sFile))
+        Next
+        Dim bkg As New EsriBkgrnd(map.getEsriMapControl) With {.LayerList = {"region", "plots"}}
+        Assert.Equal({"areas", "areas", "plots", "plots"}, Export(bkg, 0, 0, 10, 10).Select(Function(l) l.Split(CChar(vbTab))(1)))
+        bkg.LayerList = {"labels"}
+        Assert.Throws(Of InvalidCastException)(Function() Export(bkg, 0, 0, 10, 10))
+    End Sub
+
+    <Fact>
     Public Sub TheMiddlePointTestKeepsALineInTheTileHoldingItsMiddleOnly()
         Dim sData As String = NewData()
         WriteCollection(sData, "long", Feature("LineString", "[[0,5],[600,5],[900,5]]", """TOID"":""l1"""))

@@ -8,7 +8,7 @@ Public Module Helpers
 
     ''' <summary>A new folder holding the layer files roads.json (two lines, one far out), sites.json
     ''' (two points), areas.json (a polygon with a hole, one without), town.lyr (a group of roads and
-    ''' sites) and doc.mxd (sites alone).</summary>
+    ''' sites), region.lyr (a group of town and areas) and doc.mxd (sites alone).</summary>
     Public Function NewData() As String
         Dim sFolder As String = Path.Combine(Path.GetTempPath, "fmtest" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(sFolder)
@@ -22,6 +22,7 @@ Public Module Helpers
             Feature("Polygon", "[[[0,0],[10,0],[10,10],[0,10],[0,0]],[[2,2],[4,2],[4,4],[2,4],[2,2]]]", """DESCTERM"":""Building"",""TOID"":""a1"",""THEME"":""Buildings"",""HEIGHT"":7"),
             Feature("Polygon", "[[[20,0],[30,0],[30,10],[20,0]]]", """TOID"":""a2"""))
         File.WriteAllLines(Path.Combine(sFolder, "town.lyr"), {"roads.json", "sites.json"})
+        File.WriteAllLines(Path.Combine(sFolder, "region.lyr"), {"town.lyr", "areas.json"})
         File.WriteAllLines(Path.Combine(sFolder, "doc.mxd"), {"sites.json"})
         Return sFolder
     End Function

@@ -23,6 +23,8 @@ Public Class MapControlTests
         Assert.Equal(3, map.getNumEntities(window, {"roads", "town", Nothing}))
         Assert.Equal(2, map.getNumEntities(window, {"roads", "roads"}))
         Assert.Equal(0, map.getNumEntities(window, {"Roads"}))
+        ' A group inside the group is passed over.
+        Assert.Equal(2, NewMap("region.lyr").getNumEntities(window, {"region"}))
     End Sub
 
     <Fact>
@@ -33,12 +35,14 @@ Public Class MapControlTests
         map.addLayerFromFile(Path.Combine(sData, "roads.json"))
         map.addLayerFromFile(Path.Combine(sData, "sites.json"))
         map.addLayerFromFile(Path.Combine(sData, "many.json"))
+        map.addLayerFromFile(Path.Combine(sData, "town.lyr"))
         Dim found As String() = map.search("SITES", "name", " o'b", False)
         Assert.Equal({Nothing, "O'Brien House"}, found.Take(2))
         Assert.Equal(1, found.Count(Function(s) s IsNot Nothing))
         Assert.Equal(25, map.search("many", "NAME", "N", False).Count(Function(s) s IsNot Nothing))
         Assert.Equal({"Mill Lane"}, map.search("roads", "NAME", "lane", True).Where(Function(s) s IsNot Nothing))
         Assert.Empty(map.search("sites", "HEIGHT", "1", False).Where(Function(s) s IsNot Nothing))
+        Assert.Contains(MessagesShownBy(Sub() map.search("town", "NAME", "mill", False)), Function(t) t.Contains("err:"))
         Assert.Null(map.search("sites", "NAME", "church", True))
         Dim view As ItpsMapControl.Extents = map.getCurrentExtents
         Assert.Equal({700.0, 800.0}, {(view.xMin + view.xMax) / 2, (view.yMin + view.yMax) / 2})

@@ -124,6 +124,10 @@ Public Class ProgramTests
                           "POINT" & vbTab & "sites" & vbTab & "700 800" & vbTab & "TOID=" & vbTab & "NAME=Church"},
                          File.ReadAllLines(Path.Combine(sOut, "Town.vdf")))
             Assert.Contains("Town.vdf (Complete @", frm.txtStatus.Text)
+            ' A file that can't be saved, after every retry, fails the export.
+            File.WriteAllText(Path.Combine(sData, "plain"), "")
+            frm.splitEsri(Path.Combine(sData, "plain", "Town"))
+            Assert.False(CBool(Field(frm, "gbExportComplete").GetValue(frm)))
         End Using
     End Sub
 

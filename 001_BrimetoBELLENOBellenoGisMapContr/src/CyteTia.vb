@@ -24,7 +24,7 @@ Public Class CyteTia
     Public Function search(ByVal sLayer As String, ByVal sField As String, ByVal sSearch As String, ByVal bPanToFirstResult As Boolean) As String() Implements ItpsMapControl.search
         ' This holds 21 slots, and index 0 is never filled because the counter is incremented
         ' before each store. Slots that are not used stay Nothing. The same array is returned for
-        ' an empty field name, when no layer matches, or when an exception is swallowed.
+        ' an empty field name, when no layer matches, or after an error has been shown.
         Dim sArray(20) As String
         Try
             Dim lCtr As Integer
@@ -87,7 +87,7 @@ Public Class CyteTia
                 End If
             Next lCtr
         Catch ex As Exception
-
+            MessageBox.Show("err:" & ex.Message)
         End Try
         Return sArray
 
@@ -187,7 +187,7 @@ Public Class CyteTia
                                 composite = TryCast(group, ESRI.ArcGIS.Carto.ICompositeLayer)
                                 For ctr As Integer = 0 To composite.Count - 1
                                     Dim eTable As ESRI.ArcGIS.Geodatabase.ITable
-                                    eTable = TryCast(CType(composite(ctr), ESRI.ArcGIS.Carto.FeatureLayer), ESRI.ArcGIS.Geodatabase.ITable)
+                                    eTable = TryCast(composite(ctr), ESRI.ArcGIS.Geodatabase.ITable)
                                     If eTable Is Nothing Then
                                     Else
                                         numEntities = numEntities + eTable.RowCount(spatialFilter)

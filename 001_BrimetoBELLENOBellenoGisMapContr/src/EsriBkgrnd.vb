@@ -86,7 +86,7 @@ Public Class EsriBkgrnd
 
     ''' <summary>
     ''' Exports the requested layers' features that intersect the window into the given drawing.
-    ''' It returns the number of features converted over all layers.
+    ''' It returns the number of features converted over all layers; an error goes to the caller.
     ''' </summary>
     Private Function createBackgroundVdf(ByVal VD As AxVDProLib5.AxVDPro, ByVal window As Extents) As Integer Implements IMapBkgrnd.createBackgroundVdf
         Dim RowCount As Int32
@@ -139,10 +139,10 @@ Public Class EsriBkgrnd
                                 Dim grplayer = TryCast(lyr, GroupLayer)
                                 If (grplayer IsNot Nothing) Then
                                     Dim grp = TryCast(grplayer, ICompositeLayer)
-                                    ' All children of a matching group are exported, each
-                                    ' under its own name rather than the group's.
+                                    ' All feature-layer children of a matching group are
+                                    ' exported, each under its own name rather than the group's.
                                     For Layercount As Integer = 0 To grp.Count - 1
-                                        Dim featureLayer = CType(grp.Layer(Layercount), FeatureLayer)
+                                        Dim featureLayer = TryCast(grp.Layer(Layercount), FeatureLayer)
                                         aTable = TryCast(featureLayer, ITable)
                                         If aTable IsNot Nothing Then
                                             RowCount += DumpToVD(aTable, spfil, sourceWindow, featureLayer.Name)
@@ -160,7 +160,7 @@ Public Class EsriBkgrnd
             RaiseEvent statusUpdate("Exporting " & gsStatusMessage & " (Complete @ " & Now.ToShortTimeString & ")")
             Trace.WriteLine("Exporting " & gsStatusMessage & " (Complete)")
         Catch ex As Exception
-
+            Throw
         End Try
         Return RowCount
     End Function
@@ -273,7 +273,7 @@ Public Class EsriBkgrnd
                         Dim ToidStr As String = ""
 
                         If (row.Fields.FindField("Toid") >= 0) Then
-                            ToidStr = row.Value(row.Fields.FindField("Toid"))
+                            ToidStr = row.Value(row.Fields.FindField("Toid")).ToString
                         End If
 
                         If (ToidStr = "5000005101962282") Then
@@ -342,7 +342,7 @@ Public Class EsriBkgrnd
                     ElseIf poly.InteriorRingCount(ring) > 0 Then
                         Dim ToidStr As String = ""
                         If (row.Fields.FindField("Toid") >= 0) Then
-                            ToidStr = row.Value(row.Fields.FindField("Toid"))
+                            ToidStr = row.Value(row.Fields.FindField("Toid")).ToString
                         End If
 
                         If (ToidStr = "5000005101962282") Then
@@ -413,7 +413,7 @@ Public Class EsriBkgrnd
                         Dim FirstPt As IPoint = Nothing
                         Dim ToidStr As String = ""
                         If (row.Fields.FindField("Toid") >= 0) Then
-                            ToidStr = row.Value(row.Fields.FindField("Toid"))
+                            ToidStr = row.Value(row.Fields.FindField("Toid")).ToString
                         End If
                         If (ToidStr = "1000000041355") Then
                             ToidStr = ToidStr

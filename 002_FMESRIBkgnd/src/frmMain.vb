@@ -112,12 +112,13 @@ Public Class frmMain
                     Trace.WriteLine("Failure writing VDF to " & sFileName)
                     If i > 25 Then
                         Trace.WriteLine("Giving Up")
+                        gbExportComplete = False
                         bFailed = False
                     Else
                         Trace.WriteLine("Trying again")
                         ' Each retry appends to the name already in use, so names grow as AA1.vdf,
                         ' AA1_T1.vdf, AA1_T1_T2.vdf. After 26 failed attempts, each followed by a
-                        ' 5 second pause, the loop stops and no file is written.
+                        ' 5 second pause, the loop stops, no file is written and the export fails.
                         sFileName = Path.GetDirectoryName(sFileName) & "\" & Path.GetFileNameWithoutExtension(sFileName) & "_T" & i.ToString & ".vdf"
                     End If
                 End If
@@ -137,8 +138,8 @@ Public Class frmMain
 
     Public Sub splitEsri(ByVal sFolder As String)
         Trace.WriteLine("Starting to Split File")
-        ' This starts as success and only the catch at the end clears it. Every early Exit Sub,
-        ' such as an invalid grid size, still reports OK.
+        ' This starts as success; a file that can't be saved, an invalid grid size or an error
+        ' clears it.
         gbExportComplete = True
         Try
 
@@ -210,11 +211,15 @@ Public Class frmMain
             End If
             Dim dGridSize As Double
             Try
-                ' A non-numeric or non-positive grid size ends the export without writing any
+                ' A non-numeric or non-positive grid size fails the export without writing any
                 ' tiles.
                 dGridSize = Convert.ToDouble(txtGridSize.Text)
-                If dGridSize <= 0 Then Exit Sub
+                If dGridSize <= 0 Then
+                    gbExportComplete = False
+                    Exit Sub
+                End If
             Catch ex As Exception
+                gbExportComplete = False
                 Exit Sub
             End Try
 
@@ -222,11 +227,10 @@ Public Class frmMain
 
             Dim dX As Double = srExt.xMin
             Dim dY As Double = srExt.yMin
-            ' VB's \ rounds both operands to whole numbers and then truncates, so this snaps the
-            ' start down to a grid multiple. For example, xMin 1234.7 with grid 500 gives 1235 \
-            ' 500 = 2, so tiles start at 1000 and line up across runs.
-            dX = dX \ dGridSize
-            dY = dY \ dGridSize
+            ' This snaps the start down to a grid multiple. For example, xMin 1234.7 with grid 500
+            ' gives Floor(2.47) = 2, so tiles start at 1000 and line up across runs.
+            dX = Math.Floor(dX / dGridSize)
+            dY = Math.Floor(dY / dGridSize)
             dX *= dGridSize
             dY *= dGridSize
             Dim dStartX As Double = dX
@@ -305,8 +309,8 @@ Public Class frmMain
             ' Add any initialization after the InitializeComponent() call.
             cmd = New CommandLineParser
 
-            ' The command-line MODE takes priority over the ini file. Only ESRI and CADCORP,
-            ' exactly as written, create a map control.
+            ' The command-line MODE takes priority over the ini file. Only ESRI and CADCORP, in
+            ' any case, create a map control.
             Dim sGisMode As String = cmd.Item("MODE")
 
             If sGisMode.Length = 0 Then
@@ -314,8 +318,10 @@ Public Class frmMain
                 If sGisMode.Length = 0 Then
                     MsgBox("GIS Mode not set" & vbCrLf & "Either pass a MODE parameter or set MODE= in the ini file [MAPCONTROL] section", MsgBoxStyle.Critical)
                     Me.Close()
+                    Exit Sub
                 End If
             End If
+            sGisMode = sGisMode.ToUpper
             sLog = cmd.Item("DEBUG")
             If sLog.Length = 0 Then
                 sLog = ini.Item("DEBUG", "DEBUGFILE")
@@ -496,7 +502,7 @@ Public Class frmMain
         fd.Multiselect = True
         If fd.ShowDialog = Windows.Forms.DialogResult.OK Then
             For Each f As String In fd.FileNames
-                If Me.clbLyrFiles.Items.IndexOf(f) < 0 Then
+                If Not Me.sLayerFileList.ContainsValue(f & "-ON") And Not Me.sLayerFileList.ContainsValue(f & "-OFF") Then
                     Try
                         AddLayerFromFile(f)
 
