@@ -36,9 +36,8 @@ Public Class CyteTia
             Dim lField As Integer
             Dim lRow As ESRI.ArcGIS.Geodatabase.IRow
             Dim lFeature As ESRI.ArcGIS.Geodatabase.IFeature
-            Dim sField2 As String = sField
 
-            If sField2.Length = 0 Then Return sArray
+            If sField.Length = 0 Then Return sArray
             For lCtr = 0 To ESRIMAP.LayerCount - 1
                 lLayer = ESRIMAP.Layer(lCtr)
                 ' The layer name match here ignores case, while getNumEntities uses a
@@ -46,14 +45,14 @@ Public Class CyteTia
                 If String.Compare(lLayer.Name, sLayer, True) = 0 Then
                     'found it
                     lTable = TryCast(lLayer, ESRI.ArcGIS.Geodatabase.ITable)
-                    lField = lTable.FindField(sField2)
+                    lField = lTable.FindField(sField)
                     If lField > -1 Then
                         'search the layer table
                         qf = New ESRI.ArcGIS.Geodatabase.QueryFilter
                         ' Quotes in the search text are doubled so the literal stays closed, and
                         ' the text is wrapped in % for a substring match. For example, " o'brien"
                         ' becomes UPPER("NAME") Like '%O''BRIEN%'.
-                        qf.WhereClause = "UPPER(""" & sField2 & """) Like '%" & sSearch.ToUpper.Trim.Replace("'", "''") & "%'"
+                        qf.WhereClause = "UPPER(""" & sField & """) Like '%" & sSearch.ToUpper.Trim.Replace("'", "''") & "%'"
                         lCursor = lTable.Search(qf, True)
                         lRowCtr = 0
                         lRow = lCursor.NextRow
@@ -237,7 +236,7 @@ Public Class CyteTia
     Public Function getLayerName(ByVal index As Integer) As String Implements ItpsMapControl.getLayerName
         Return ESRIMAP.Layer(index).Name
     End Function
-    Private Property ItpsMapControl_item(ByVal index As Integer) As Boolean Implements ItpsMapControl.LayerVisibility
+    Private Property LayerVisibility(ByVal index As Integer) As Boolean Implements ItpsMapControl.LayerVisibility
         Get
             Return ESRIMAP.Layer(index).Visible
         End Get
