@@ -141,8 +141,8 @@ Public Class EsriBkgrnd
                                     Dim grp = TryCast(grplayer, ICompositeLayer)
                                     ' All feature-layer children of a matching group are
                                     ' exported, each under its own name rather than the group's.
-                                    For Layercount As Integer = 0 To grp.Count - 1
-                                        Dim featureLayer = TryCast(grp.Layer(Layercount), FeatureLayer)
+                                    For childIndex As Integer = 0 To grp.Count - 1
+                                        Dim featureLayer = TryCast(grp.Layer(childIndex), FeatureLayer)
                                         aTable = TryCast(featureLayer, ITable)
                                         If aTable IsNot Nothing Then
                                             RowCount += DumpToVD(aTable, spfil, sourceWindow, featureLayer.Name)
@@ -475,7 +475,6 @@ Public Class EsriBkgrnd
                                         text.Height = CDbl(row.Value(row.Fields.FindField("TEXTHEIGHT")))
                                     End If
                                     If (row.Fields.FindField("TEXTANGLE") >= 0) Then
-                                        Dim sText As String = row.Value(row.Fields.FindField("TEXTANGLE")).ToString()
                                         ' TEXTANGLE is in degrees and the text rotation is in
                                         ' radians: 90 becomes pi/2, about 1.5708.
                                         text.Rotation = ((row.Value(row.Fields.FindField("TEXTANGLE")) * Math.PI) / 180)
