@@ -634,8 +634,8 @@ Public Class frmMain
     End Sub
 
     Private Sub frmMain_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
-        ' 112 is the key value of F1. KeyPreview lets the form see it whatever control has focus.
-        If e.KeyValue = 112 Then
+        ' KeyPreview lets the form see F1 whatever control has focus.
+        If e.KeyValue = Keys.F1 Then
             Me.bellenoGisMapControl.showHelpInfo()
         End If
     End Sub
